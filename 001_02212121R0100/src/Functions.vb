@@ -793,6 +793,32 @@ Module Functions
     ''' GoLoadConfigurationData skips the header and reads the same 512 lines back.
     ''' </summary>
     Public Sub GoSaveConfigurationData(ByVal FilePath As String, ByVal FileName As String)
+        GoSaveImageData(FilePath, FileName, Form1.DevMemImgWorking, 512)
+    End Sub
+
+    ''' <summary>
+    ''' Saves DevCalImage's 256 bytes in the layout of the configuration file.
+    ''' </summary>
+    Public Sub GoSaveCalibrationData(ByVal FilePath As String, ByVal FileName As String)
+        GoSaveImageData(FilePath, FileName, Form1.DevCalImage, 256)
+    End Sub
+
+    ''' <summary>
+    ''' Loads a file written by GoSaveCalibrationData into DevCalImage and shows its values in the
+    ''' TB_Cal_* boxes; a file that fails leaves both as they were.
+    ''' </summary>
+    Public Sub GoLoadCalibrationData(ByVal FilePath As Object, ByVal FileName As Object)
+        Dim Box() As Control
+        Dim ix As Integer
+        If GoLoadImageData(FilePath, FileName, Form1.DevCalImage, 256) Then
+            For ix = 0 To 62
+                Box = Form1.Controls.Find("TB_Cal_" & ix, True)
+                If Box.Length > 0 Then Box(0).Text = BitConverter.ToSingle(Form1.DevCalImage, 4 * ix)
+            Next ix
+        End If
+    End Sub
+
+    Private Sub GoSaveImageData(ByVal FilePath As String, ByVal FileName As String, ByVal Image() As Byte, ByVal Count As Integer)
         Dim MemCount As Integer
         Dim FileWriter As System.IO.StreamWriter
         ' FilePath and FileName are joined with a backslash; an existing file of that name is
@@ -803,8 +829,8 @@ Module Functions
             FileWriter.WriteLine(System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase))
             ' Exactly 512 values, addresses 0 to 511, the same span the copy and compare routines
             ' use.
-            For MemCount = 0 To 511
-                FileWriter.WriteLine(CInt(Form1.DevMemImgWorking(MemCount)))
+            For MemCount = 0 To Count - 1
+                FileWriter.WriteLine(CInt(Image(MemCount)))
             Next MemCount
             ' Close file.
             FileWriter.Close()
@@ -825,6 +851,10 @@ Module Functions
     ''' message box and jumps to Test_Error.
     ''' </summary>
     Public Sub GoLoadConfigurationData(ByVal FilePath As Object, ByVal FileName As Object)
+        GoLoadImageData(FilePath, FileName, Form1.DevMemImgWorking, 512)
+    End Sub
+
+    Private Function GoLoadImageData(ByVal FilePath As Object, ByVal FileName As Object, ByVal Image() As Byte, ByVal Count As Integer) As Boolean
         Dim strData As String
         Dim MemCount As Integer
         ' Declared with 513 slots; indices 0 to 511 are used.
@@ -852,7 +882,7 @@ Module Functions
         Try
             ' Lines past the end of the file come back as Nothing, which CDbl_Chk treats like an
             ' empty string, so a short file loads 0 for the missing addresses.
-            For MemCount = 0 To 511
+            For MemCount = 0 To Count - 1
                 strData = FileReader.ReadLine()
                 ' Each Double is converted to a Byte: fractions round to a whole number, and a
                 ' value outside 0 to 255 raises an overflow that the Catch below reports as a load
@@ -865,12 +895,13 @@ Module Functions
         End Try
         ' Reached only when every line was converted, so the working image is replaced in one
         ' pass.
-        For MemCount = 0 To 511
-            Form1.DevMemImgWorking(MemCount) = cmdData(MemCount)
+        For MemCount = 0 To Count - 1
+            Image(MemCount) = cmdData(MemCount)
         Next MemCount
+        Return True
 ' Common exit for all three failure paths; the image is untouched when any of them is taken.
 Test_Error:
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Queries the device's identity in order: an echo command with a fixed text, then
@@ -1310,7 +1341,7 @@ Test_Error:
                     success = SetupDiGetDeviceInterfaceDetail(deviceInfoSet, deviceInterfaceData, deviceInterfaceDetailData, requiredSize, requiredSize, IntPtr.Zero)
 
                     ' Skip over cbsize (4 bytes) to get the address of the devicePathName.
-                    Dim pdevicePathName As IntPtr = New IntPtr(deviceInterfaceDetailData.ToInt32 + 4)
+                    Dim pdevicePathName As IntPtr = New IntPtr(deviceInterfaceDetailData.ToInt64 + 4)
 
                     ' Get the String containing the devicePathName.
                     devicePathName(memberIndex) = Marshal.PtrToStringAuto(pdevicePathName)
@@ -2000,32 +2031,6 @@ Test_Error:
         Else
             Form1.CheckBox3.Checked = False
         End If
-        ' Byte 3 bits 1 and 0 pick the button that TransferFormToDevMemImgWorking uses to choose
-        ' how set points 82 to 94 are derived: 3 gives RadioButton27, 2 RadioButton31, 1
-        ' RadioButton32, 0 RadioButton33.
-        If (Form1.DevMemImgWorking(3) And &H2) <> 0 Then
-            If (Form1.DevMemImgWorking(3) And &H1) <> 0 Then
-                Form1.RadioButton27.Checked = True
-            Else
-                Form1.RadioButton31.Checked = True
-            End If
-        Else
-            If (Form1.DevMemImgWorking(3) And &H1) <> 0 Then
-                Form1.RadioButton32.Checked = True
-            Else
-                Form1.RadioButton33.Checked = True
-            End If
-        End If
-        If (Form1.DevMemImgWorking(3) And &H4) <> 0 Then
-            Form1.RadioButton11.Checked = True
-        Else
-            Form1.RadioButton12.Checked = True
-        End If
-        If (Form1.DevMemImgWorking(3) And &H8) <> 0 Then
-            Form1.CheckBox11.Checked = True
-        Else
-            Form1.CheckBox11.Checked = False
-        End If
         If (Form1.DevMemImgWorking(4) And &H1) <> 0 Then
             Form1.RadioButton49.Checked = True
         Else
@@ -2066,26 +2071,6 @@ Test_Error:
         Else
             Form1.CheckBox4.Checked = False
         End If
-        ' Byte 5 bits 1 and 0 pick the button that chooses how set points 130 to 142 are derived:
-        ' 3 gives RadioButton34, 2 RadioButton35, 1 RadioButton36, 0 RadioButton37.
-        If (Form1.DevMemImgWorking(5) And &H2) <> 0 Then
-            If (Form1.DevMemImgWorking(5) And &H1) <> 0 Then
-                Form1.RadioButton34.Checked = True
-            Else
-                Form1.RadioButton35.Checked = True
-            End If
-        Else
-            If (Form1.DevMemImgWorking(5) And &H1) <> 0 Then
-                Form1.RadioButton36.Checked = True
-            Else
-                Form1.RadioButton37.Checked = True
-            End If
-        End If
-        If (Form1.DevMemImgWorking(5) And &H4) <> 0 Then
-            Form1.RadioButton9.Checked = True
-        Else
-            Form1.RadioButton10.Checked = True
-        End If
         If (Form1.DevMemImgWorking(6) And &H1) <> 0 Then
             Form1.CheckBox9.Checked = True
         Else
@@ -2120,7 +2105,7 @@ Test_Error:
         End Select
         ' Each byte becomes one character through Chr; TransferFormToDevMemImgWorking turns the
         ' four characters of TextDef back into bytes 16 to 19.
-        Form1.TextDef.Text = Chr(Form1.DevMemImgWorking(16)) & Chr(Form1.DevMemImgWorking(17)) & Chr(Form1.DevMemImgWorking(18)) & Chr(Form1.DevMemImgWorking(19))
+        Form1.TB_Disp_Message.Text = Chr(Form1.DevMemImgWorking(16)) & Chr(Form1.DevMemImgWorking(17)) & Chr(Form1.DevMemImgWorking(18)) & Chr(Form1.DevMemImgWorking(19))
         ' Bytes 26 and 27 form a little-endian 16-bit value made signed by subtracting 65536 from
         ' large results. Example: low 56 and high 255 give 255 * 256 + 56 = 65336, minus 65536 =
         ' -200.
@@ -2154,26 +2139,13 @@ Test_Error:
         ' and the two limits at 98 and 102.
         Form1.TextBox9.Text = Convert_Array_To_Double(74)
         Form1.TextBox10.Text = Convert_Array_To_Double(78)
-        Form1.TextBox15.Text = Convert_Array_To_Double(82)
-        Form1.TextBox16.Text = Convert_Array_To_Double(86)
-        Form1.TextBox17.Text = Convert_Array_To_Double(90)
-        Form1.TextBox18.Text = Convert_Array_To_Double(94)
-        Form1.TextBox6.Text = Convert_Array_To_Double(98)
-        Form1.TextBox5.Text = Convert_Array_To_Double(102)
-        If Form1.DevMemImgWorking(106) > Form1.TrackBar2.Maximum Then Form1.DevMemImgWorking(106) = Form1.TrackBar2.Maximum
-        If Form1.DevMemImgWorking(106) < Form1.TrackBar2.Minimum Then Form1.DevMemImgWorking(106) = Form1.TrackBar2.Minimum
-        Form1.TrackBar2.Value = Form1.DevMemImgWorking(106)
+        TransferDevMemImgWorkingToFormAlarm(0)
         UpdateScrollBarValues()
         Form1.TrackBar8.Value = Form1.DevMemImgWorking(107)
         Form1.TextOp2.Text = Chr(Form1.DevMemImgWorking(112)) & Chr(Form1.DevMemImgWorking(113)) & Chr(Form1.DevMemImgWorking(114)) & Chr(Form1.DevMemImgWorking(115))
         Form1.TextBox12.Text = Convert_Array_To_Double(122)
         Form1.TextBox11.Text = Convert_Array_To_Double(126)
-        Form1.TextBox8.Text = Convert_Array_To_Double(146)
-        Form1.TextBox7.Text = Convert_Array_To_Double(150)
-        If Form1.DevMemImgWorking(154) > Form1.TrackBar3.Maximum Then Form1.DevMemImgWorking(154) = Form1.TrackBar3.Maximum
-        If Form1.DevMemImgWorking(154) < Form1.TrackBar3.Minimum Then Form1.DevMemImgWorking(154) = Form1.TrackBar3.Minimum
-        Form1.TrackBar3.Value = Form1.DevMemImgWorking(154)
-        Form1.TrackBar3Label.Text = Format(Form1.TrackBar3.Value, "") & "%"
+        TransferDevMemImgWorkingToFormAlarm(1)
         Form1.TrackBar9.Value = Form1.DevMemImgWorking(155)
         ' Twenty linearisation inputs start at byte 184 and twenty outputs at 264, four bytes
         ' each; point 5, for example, is read from 204 and 284.
@@ -2186,9 +2158,9 @@ Test_Error:
         ' Byte 504 holds the point count minus one: a stored 1 to 19 gives TrackBar10 values 2 to
         ' 20, and anything else, including 0, gives 20.
         If (Form1.DevMemImgWorking(504) >= 1) And (Form1.DevMemImgWorking(504) <= 19) Then
-            Form1.TrackBar10.Value = Form1.DevMemImgWorking(504) + 1
+            Form1.Track_Scale_NoDataPnts.Value = Form1.DevMemImgWorking(504) + 1
         Else
-            Form1.TrackBar10.Value = 20
+            Form1.Track_Scale_NoDataPnts.Value = 20
         End If
 
         ' With the controls set, UpdateScrollBar10Values shows the rows for the active points and
@@ -2285,23 +2257,6 @@ Test_Error:
         If Form1.CheckBox3.Checked Then
             Form1.DevMemImgWorking(2) = Form1.DevMemImgWorking(2) Or &H80
         End If
-        If Form1.RadioButton27.Checked Then
-            Form1.DevMemImgWorking(3) = Form1.DevMemImgWorking(3) Or &H3
-        Else
-            If Form1.RadioButton31.Checked Then
-                Form1.DevMemImgWorking(3) = Form1.DevMemImgWorking(3) Or &H2
-            Else
-                If Form1.RadioButton32.Checked Then
-                    Form1.DevMemImgWorking(3) = Form1.DevMemImgWorking(3) Or &H1
-                End If
-            End If
-        End If
-        If Form1.RadioButton11.Checked Then
-            Form1.DevMemImgWorking(3) = Form1.DevMemImgWorking(3) Or &H4
-        End If
-        If Form1.CheckBox11.Checked Then
-            Form1.DevMemImgWorking(3) = Form1.DevMemImgWorking(3) Or &H8
-        End If
         If Form1.RadioButton49.Checked Then
             Form1.DevMemImgWorking(4) = Form1.DevMemImgWorking(4) Or &H1
         End If
@@ -2327,20 +2282,6 @@ Test_Error:
         End If
         If Form1.CheckBox4.Checked Then
             Form1.DevMemImgWorking(4) = Form1.DevMemImgWorking(4) Or &H80
-        End If
-        If Form1.RadioButton34.Checked Then
-            Form1.DevMemImgWorking(5) = Form1.DevMemImgWorking(5) Or &H3
-        Else
-            If Form1.RadioButton35.Checked Then
-                Form1.DevMemImgWorking(5) = Form1.DevMemImgWorking(5) Or &H2
-            Else
-                If Form1.RadioButton36.Checked Then
-                    Form1.DevMemImgWorking(5) = Form1.DevMemImgWorking(5) Or &H1
-                End If
-            End If
-        End If
-        If Form1.RadioButton9.Checked Then
-            Form1.DevMemImgWorking(5) = Form1.DevMemImgWorking(5) Or &H4
         End If
         If Form1.CheckBox9.Checked Then
             Form1.DevMemImgWorking(6) = Form1.DevMemImgWorking(6) Or &H1
@@ -2381,10 +2322,10 @@ Test_Error:
         End If
         ' Each of the first four characters of TextDef becomes one byte; the text needs at least
         ' four characters, since Mid past the end yields an empty string that Asc rejects.
-        Form1.DevMemImgWorking(16) = Asc(Mid(Form1.TextDef.Text, 1, 1))
-        Form1.DevMemImgWorking(17) = Asc(Mid(Form1.TextDef.Text, 2, 1))
-        Form1.DevMemImgWorking(18) = Asc(Mid(Form1.TextDef.Text, 3, 1))
-        Form1.DevMemImgWorking(19) = Asc(Mid(Form1.TextDef.Text, 4, 1))
+        Form1.DevMemImgWorking(16) = Asc(Mid(Form1.TB_Disp_Message.Text, 1, 1))
+        Form1.DevMemImgWorking(17) = Asc(Mid(Form1.TB_Disp_Message.Text, 2, 1))
+        Form1.DevMemImgWorking(18) = Asc(Mid(Form1.TB_Disp_Message.Text, 3, 1))
+        Form1.DevMemImgWorking(19) = Asc(Mid(Form1.TB_Disp_Message.Text, 4, 1))
         ' Bytes 20 to 25 hold TrackBar1's value twice in one of three pairs chosen by the byte 0
         ' mode: 24 and 25 for RadioButton8, 22 and 23 for RadioButton7, 20 and 21 for
         ' RadioButton5; with RadioButton6 all six stay 0.
@@ -2545,69 +2486,7 @@ Test_Error:
         End If
         Convert_Double_To_Array(CDbl_Chk(Form1.TextBox9.Text), 74)
         Convert_Double_To_Array(CDbl_Chk(Form1.TextBox10.Text), 78)
-        Form1.DevMemImgWorking(106) = Form1.TrackBar2.Value
-        ' With bit 3 of byte 3 set (CheckBox11) the four set points come straight from TextBox15
-        ' to 18; otherwise they are derived from the two limits in TextBox6 and TextBox5.
-        If (Form1.DevMemImgWorking(3) And &H8) <> 0 Then ' Dynamic set points
-            ' Three passes of neighbour swaps sort the four texts into descending order when bit 1
-            ' of byte 3 is set, so 10, 40, 20, 30 becomes 40, 30, 20, 10; with bit 1 clear only
-            ' TextBox15 and TextBox16 are ordered.
-            For ix = 1 To 3
-                If CDbl_Chk(Form1.TextBox15.Text) < CDbl_Chk(Form1.TextBox16.Text) Then
-                    Temp_Str_lt = Form1.TextBox15.Text : Form1.TextBox15.Text = Form1.TextBox16.Text : Form1.TextBox16.Text = Temp_Str_lt
-                End If
-                If (Form1.DevMemImgWorking(3) And &H2) <> 0 Then
-                    If CDbl_Chk(Form1.TextBox16.Text) < CDbl_Chk(Form1.TextBox17.Text) Then
-                        Temp_Str_lt = Form1.TextBox16.Text : Form1.TextBox16.Text = Form1.TextBox17.Text : Form1.TextBox17.Text = Temp_Str_lt
-                    End If
-                    If CDbl_Chk(Form1.TextBox17.Text) < CDbl_Chk(Form1.TextBox18.Text) Then
-                        Temp_Str_lt = Form1.TextBox17.Text : Form1.TextBox17.Text = Form1.TextBox18.Text : Form1.TextBox18.Text = Temp_Str_lt
-                    End If
-                End If
-            Next ix
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox15.Text), 82)
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox16.Text), 86)
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox17.Text), 90)
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox18.Text), 94)
-        Else
-            ' With bit 1 of byte 3 set, TextBox6 is made the larger limit before storing.
-            If (Form1.DevMemImgWorking(3) And &H2) <> 0 Then
-                If CDbl_Chk(Form1.TextBox5.Text) > CDbl_Chk(Form1.TextBox6.Text) Then
-                    Temp_Str_lt = Form1.TextBox5.Text : Form1.TextBox5.Text = Form1.TextBox6.Text : Form1.TextBox6.Text = Temp_Str_lt
-                End If
-            End If
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox6.Text), 98)
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 102)
-            ' Each button fills set points 82, 86, 90 and 94 from the limits, with byte 106 as a
-            ' percentage. Example for the last branch with the defaults: TextBox6 = 75, TextBox5 =
-            ' 25 and byte 106 = 1 give 75, 75 * 0.99 = 74.25, 25 and 25, the values GoLoadDefaults
-            ' writes.
-            If Form1.RadioButton27.Checked Then
-                Convert_Double_To_Array(CDbl_Chk(Form1.TextBox6.Text), 82)
-                Convert_Double_To_Array((CDbl_Chk(Form1.TextBox6.Text) * (1 - Form1.DevMemImgWorking(106) / 100)), 86)
-                Convert_Double_To_Array((CDbl_Chk(Form1.TextBox5.Text) * (1 + Form1.DevMemImgWorking(106) / 100)), 90)
-                Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 94)
-            Else
-                If Form1.RadioButton31.Checked Then
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox6.Text) * (1 + Form1.DevMemImgWorking(106) / 100)), 82)
-                    Convert_Double_To_Array(CDbl_Chk(Form1.TextBox6.Text), 86)
-                    Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 90)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox5.Text) * (1 - Form1.DevMemImgWorking(106) / 100)), 94)
-                Else
-                    If Form1.RadioButton32.Checked Then
-                        Convert_Double_To_Array((CDbl_Chk(Form1.TextBox6.Text) * (1 + Form1.DevMemImgWorking(106) / 100)), 82)
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox6.Text), 86)
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 90)
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 94)
-                    Else
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox6.Text), 82)
-                        Convert_Double_To_Array((CDbl_Chk(Form1.TextBox6.Text) * (1 - Form1.DevMemImgWorking(106) / 100)), 86)
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 90)
-                        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox5.Text), 94)
-                    End If
-                End If
-            End If
-        End If
+        TransferFormToDevMemImgWorkingAlarm(0)
         Form1.DevMemImgWorking(107) = Form1.TrackBar8.Value
         Form1.DevMemImgWorking(112) = Asc(Mid(Form1.TextOp2.Text, 1, 1))
         Form1.DevMemImgWorking(113) = Asc(Mid(Form1.TextOp2.Text, 2, 1))
@@ -2637,42 +2516,7 @@ Test_Error:
         End If
         Convert_Double_To_Array(CDbl_Chk(Form1.TextBox12.Text), 122)
         Convert_Double_To_Array(CDbl_Chk(Form1.TextBox11.Text), 126)
-        Form1.DevMemImgWorking(154) = Form1.TrackBar3.Value
-        ' Same derivation for the second group: limits in TextBox8 and TextBox7 at 146 and 150,
-        ' percentage in byte 154, set points at 130 to 142 chosen by RadioButton34 to 37. With bit
-        ' 1 of byte 5 set, TextBox8 is made the larger limit first.
-        If (Form1.DevMemImgWorking(5) And &H2) <> 0 Then ' Arrange so the highest value is in sensor value one.
-            If CDbl_Chk(Form1.TextBox7.Text) > CDbl_Chk(Form1.TextBox8.Text) Then
-                Temp_Str_lt = Form1.TextBox7.Text : Form1.TextBox7.Text = Form1.TextBox8.Text : Form1.TextBox8.Text = Temp_Str_lt
-            End If
-        End If
-        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox8.Text), 146)
-        Convert_Double_To_Array(CDbl_Chk(Form1.TextBox7.Text), 150)
-        If Form1.RadioButton34.Checked Then
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox8.Text), 130)
-            Convert_Double_To_Array((CDbl_Chk(Form1.TextBox8.Text) * (1 - Form1.DevMemImgWorking(154) / 100)), 134)
-            Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text) * (1 + Form1.DevMemImgWorking(154) / 100)), 138)
-            Convert_Double_To_Array(CDbl_Chk(Form1.TextBox7.Text), 142)
-        Else
-            If Form1.RadioButton35.Checked Then
-                Convert_Double_To_Array((CDbl_Chk(Form1.TextBox8.Text) * (1 + Form1.DevMemImgWorking(154) / 100)), 130)
-                Convert_Double_To_Array(CDbl_Chk(Form1.TextBox8.Text), 134)
-                Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text)), 138)
-                Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text) * (1 - Form1.DevMemImgWorking(154) / 100)), 142)
-            Else
-                If Form1.RadioButton36.Checked Then
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox8.Text) * (1 + Form1.DevMemImgWorking(154) / 100)), 130)
-                    Convert_Double_To_Array(CDbl_Chk(Form1.TextBox8.Text), 134)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text)), 138)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text)), 142)
-                Else
-                    Convert_Double_To_Array(CDbl_Chk(Form1.TextBox8.Text), 130)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox8.Text) * (1 - Form1.DevMemImgWorking(154) / 100)), 134)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text)), 138)
-                    Convert_Double_To_Array((CDbl_Chk(Form1.TextBox7.Text)), 142)
-                End If
-            End If
-        End If
+        TransferFormToDevMemImgWorkingAlarm(1)
         Form1.DevMemImgWorking(155) = Form1.TrackBar9.Value
         ' Linearisation points are stored as typed; the slopes and intercepts are computed from
         ' them below.
@@ -2704,7 +2548,157 @@ Test_Error:
             Convert_Double_To_Array(temp_Value, 424 + 4 * ix)
         Next ix
         ' Stores the point count minus one, so TrackBar10 = 2 stores 1.
-        Form1.DevMemImgWorking(504) = Form1.TrackBar10.Value - 1
+        Form1.DevMemImgWorking(504) = Form1.Track_Scale_NoDataPnts.Value - 1
+    End Sub
+
+    ''' <summary>
+    ''' Alarm n's controls (0 or 1): the four set-point buttons for flag values 3, 2, 1 and 0, the
+    ''' two relay buttons for flag bit 2 set and clear, the high and low limits, the percentage track
+    ''' bar, then for alarm 0 only the dynamic set-point box and its four set points.
+    ''' </summary>
+    Private Function AlarmControls(ByVal n As Integer) As Object()
+        If n = 0 Then
+            Return New Object() {Form1.RadioButton27, Form1.RadioButton31, Form1.RadioButton32, Form1.RadioButton33, Form1.RadioButton11, Form1.RadioButton12, Form1.TextBox6, Form1.TextBox5, Form1.TrackBar2, Form1.CheckBox11, Form1.TextBox15, Form1.TextBox16, Form1.TextBox17, Form1.TextBox18}
+        End If
+        Return New Object() {Form1.RadioButton34, Form1.RadioButton35, Form1.RadioButton36, Form1.RadioButton37, Form1.RadioButton9, Form1.RadioButton10, Form1.TextBox8, Form1.TextBox7, Form1.TrackBar3, Nothing}
+    End Function
+
+    ''' <summary>
+    ''' The alarm part of TransferDevMemImgWorkingToForm for alarm n: its flags are in byte 3 + 2 * n
+    ''' and its values lie 48 * n bytes after alarm 0's (set points 82 to 94, limits 98 and 102,
+    ''' percentage 106).
+    ''' </summary>
+    Public Sub TransferDevMemImgWorkingToFormAlarm(ByVal n As Integer)
+        Dim C() As Object = AlarmControls(n)
+        Dim F As Integer = 3 + 2 * n
+        Dim B As Integer = 48 * n
+        ' Flag bits 1 and 0 pick the button that chooses how the set points are derived: 3 gives
+        ' the first, 2 the second, 1 the third, 0 the fourth.
+        If (Form1.DevMemImgWorking(F) And &H2) <> 0 Then
+            If (Form1.DevMemImgWorking(F) And &H1) <> 0 Then
+                C(0).Checked = True
+            Else
+                C(1).Checked = True
+            End If
+        Else
+            If (Form1.DevMemImgWorking(F) And &H1) <> 0 Then
+                C(2).Checked = True
+            Else
+                C(3).Checked = True
+            End If
+        End If
+        If (Form1.DevMemImgWorking(F) And &H4) <> 0 Then
+            C(4).Checked = True
+        Else
+            C(5).Checked = True
+        End If
+        If C(9) IsNot Nothing Then
+            C(9).Checked = (Form1.DevMemImgWorking(F) And &H8) <> 0
+            C(10).Text = Convert_Array_To_Double(82 + B)
+            C(11).Text = Convert_Array_To_Double(86 + B)
+            C(12).Text = Convert_Array_To_Double(90 + B)
+            C(13).Text = Convert_Array_To_Double(94 + B)
+        End If
+        C(6).Text = Convert_Array_To_Double(98 + B)
+        C(7).Text = Convert_Array_To_Double(102 + B)
+        If Form1.DevMemImgWorking(106 + B) > C(8).Maximum Then Form1.DevMemImgWorking(106 + B) = C(8).Maximum
+        If Form1.DevMemImgWorking(106 + B) < C(8).Minimum Then Form1.DevMemImgWorking(106 + B) = C(8).Minimum
+        C(8).Value = Form1.DevMemImgWorking(106 + B)
+        UpdateScrollBarValues()
+    End Sub
+
+    ''' <summary>
+    ''' The alarm part of TransferFormToDevMemImgWorking for alarm n, in the layout that
+    ''' TransferDevMemImgWorkingToFormAlarm reads.
+    ''' </summary>
+    Public Sub TransferFormToDevMemImgWorkingAlarm(ByVal n As Integer)
+        Dim ix As Int16
+        Dim Temp_Str_lt As String
+        Dim C() As Object = AlarmControls(n)
+        Dim F As Integer = 3 + 2 * n
+        Dim B As Integer = 48 * n
+
+        Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) And &HF0
+        If C(0).Checked Then
+            Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) Or &H3
+        Else
+            If C(1).Checked Then
+                Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) Or &H2
+            Else
+                If C(2).Checked Then
+                    Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) Or &H1
+                End If
+            End If
+        End If
+        If C(4).Checked Then
+            Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) Or &H4
+        End If
+        If C(9) IsNot Nothing AndAlso C(9).Checked Then
+            Form1.DevMemImgWorking(F) = Form1.DevMemImgWorking(F) Or &H8
+        End If
+        Form1.DevMemImgWorking(106 + B) = C(8).Value
+        ' With flag bit 3 set (CheckBox11, alarm 0 only) the four set points come straight from
+        ' TextBox15 to 18; otherwise they are derived from the two limits.
+        If (Form1.DevMemImgWorking(F) And &H8) <> 0 Then ' Dynamic set points
+            ' Three passes of neighbour swaps sort the four texts into descending order when bit 1
+            ' of the flags is set, so 10, 40, 20, 30 becomes 40, 30, 20, 10; with bit 1 clear only
+            ' the first two are ordered.
+            For ix = 1 To 3
+                If CDbl_Chk(C(10).Text) < CDbl_Chk(C(11).Text) Then
+                    Temp_Str_lt = C(10).Text : C(10).Text = C(11).Text : C(11).Text = Temp_Str_lt
+                End If
+                If (Form1.DevMemImgWorking(F) And &H2) <> 0 Then
+                    If CDbl_Chk(C(11).Text) < CDbl_Chk(C(12).Text) Then
+                        Temp_Str_lt = C(11).Text : C(11).Text = C(12).Text : C(12).Text = Temp_Str_lt
+                    End If
+                    If CDbl_Chk(C(12).Text) < CDbl_Chk(C(13).Text) Then
+                        Temp_Str_lt = C(12).Text : C(12).Text = C(13).Text : C(13).Text = Temp_Str_lt
+                    End If
+                End If
+            Next ix
+            Convert_Double_To_Array(CDbl_Chk(C(10).Text), 82 + B)
+            Convert_Double_To_Array(CDbl_Chk(C(11).Text), 86 + B)
+            Convert_Double_To_Array(CDbl_Chk(C(12).Text), 90 + B)
+            Convert_Double_To_Array(CDbl_Chk(C(13).Text), 94 + B)
+        Else
+            ' With bit 1 of the flags set, the high limit is made the larger one before storing.
+            If (Form1.DevMemImgWorking(F) And &H2) <> 0 Then
+                If CDbl_Chk(C(7).Text) > CDbl_Chk(C(6).Text) Then
+                    Temp_Str_lt = C(7).Text : C(7).Text = C(6).Text : C(6).Text = Temp_Str_lt
+                End If
+            End If
+            Convert_Double_To_Array(CDbl_Chk(C(6).Text), 98 + B)
+            Convert_Double_To_Array(CDbl_Chk(C(7).Text), 102 + B)
+            ' Each button fills the four set points from the limits, with byte 106 + B as a
+            ' percentage. Example for the last button with the defaults: limits 75 and 25 and a
+            ' percentage of 1 give 75, 75 * 0.99 = 74.25, 25 and 25, the values GoLoadDefaults
+            ' writes.
+            If C(0).Checked Then
+                Convert_Double_To_Array(CDbl_Chk(C(6).Text), 82 + B)
+                Convert_Double_To_Array((CDbl_Chk(C(6).Text) * (1 - Form1.DevMemImgWorking(106 + B) / 100)), 86 + B)
+                Convert_Double_To_Array((CDbl_Chk(C(7).Text) * (1 + Form1.DevMemImgWorking(106 + B) / 100)), 90 + B)
+                Convert_Double_To_Array(CDbl_Chk(C(7).Text), 94 + B)
+            Else
+                If C(1).Checked Then
+                    Convert_Double_To_Array((CDbl_Chk(C(6).Text) * (1 + Form1.DevMemImgWorking(106 + B) / 100)), 82 + B)
+                    Convert_Double_To_Array(CDbl_Chk(C(6).Text), 86 + B)
+                    Convert_Double_To_Array(CDbl_Chk(C(7).Text), 90 + B)
+                    Convert_Double_To_Array((CDbl_Chk(C(7).Text) * (1 - Form1.DevMemImgWorking(106 + B) / 100)), 94 + B)
+                Else
+                    If C(2).Checked Then
+                        Convert_Double_To_Array((CDbl_Chk(C(6).Text) * (1 + Form1.DevMemImgWorking(106 + B) / 100)), 82 + B)
+                        Convert_Double_To_Array(CDbl_Chk(C(6).Text), 86 + B)
+                        Convert_Double_To_Array(CDbl_Chk(C(7).Text), 90 + B)
+                        Convert_Double_To_Array(CDbl_Chk(C(7).Text), 94 + B)
+                    Else
+                        Convert_Double_To_Array(CDbl_Chk(C(6).Text), 82 + B)
+                        Convert_Double_To_Array((CDbl_Chk(C(6).Text) * (1 - Form1.DevMemImgWorking(106 + B) / 100)), 86 + B)
+                        Convert_Double_To_Array(CDbl_Chk(C(7).Text), 90 + B)
+                        Convert_Double_To_Array(CDbl_Chk(C(7).Text), 94 + B)
+                    End If
+                End If
+            End If
+        End If
     End Sub
 
     ''' <summary>
@@ -2944,7 +2938,7 @@ Test_Error:
         For ix = 506 To 511
             Form1.DevMemImgWorking(ix) = 0
         Next ix
-        Form1.Panel5.Visible = True
+        Form1.Panel_Scale_Lin_Graph.Visible = True
     End Sub
 
     ''' <summary>
@@ -3002,7 +2996,7 @@ Test_Error:
     ''' </summary>
     Public Sub UpdateScrollBar10Values() ' Show the linearization points in use.
         Dim ix, MaxValues As Int16
-        MaxValues = Form1.TrackBar10.Value
+        MaxValues = Form1.Track_Scale_NoDataPnts.Value
         For ix = 2 To 19
             If ix >= MaxValues Then
                 Get_Lin_Lab_Ref(ix).Visible = False
@@ -3027,8 +3021,8 @@ Test_Error:
         Dim Linear_Valid As Boolean
         Dim Min_In, Max_In, Min_Out, Max_Out As Double
 
-        MaxValues = Form1.TrackBar10.Value
-        Form1.TrackBar10.Enabled = True
+        MaxValues = Form1.Track_Scale_NoDataPnts.Value
+        Form1.Track_Scale_NoDataPnts.Enabled = True
         Linear_Valid = True
         For ix = 1 To MaxValues - 1
             If CDbl_Chk(Get_Lin_In_Ref(ix - 1).text) >= CDbl_Chk(Get_Lin_In_Ref(ix).text) Then
@@ -3041,11 +3035,11 @@ Test_Error:
         Next ix
         If Linear_Valid Then
             Form1.Label74.Visible = False
-            Form1.Label75.Visible = False
+            Form1.Label42.Visible = False
 
         Else
             Form1.Label74.Visible = True
-            Form1.Label75.Visible = True
+            Form1.Label42.Visible = True
         End If
 
         If Linear_Valid Then
@@ -3058,7 +3052,7 @@ Test_Error:
                 If CDbl_Chk(Get_Lin_Out_Ref(ix).text) < Max_Out Then Max_Out = CDbl_Chk(Get_Lin_Out_Ref(ix).text)
             Next ix
         End If
-        Form1.Panel5.Invalidate()
+        Form1.Panel_Scale_Lin_Graph.Invalidate()
     End Sub
 
     ''' <summary>
