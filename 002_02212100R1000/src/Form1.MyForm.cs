@@ -16,7 +16,7 @@ namespace _022121_00_R10_00
             byte[] BufferOut = null;
             byte ByteLoop;
             ushort PageLoop;
-            if (!GallenexDeviceDetected)
+            if (!ApmDeviceDetected)
             {
                 Interaction.MsgBox(BrandProdCodeName + " unit not connected, Calibration data not written", MsgBoxStyle.OkOnly, "Error");
             }
@@ -25,7 +25,7 @@ namespace _022121_00_R10_00
                 this.CalPasswordEntered = true;
                 // Padding with spaces means Mid always gets nine characters, so a short or empty
                 // firmware string falls through the switch instead of matching part of a code.
-                switch (Strings.Mid(GallenexDeviceProductFirmware + "         ", 1, 9))
+                switch (Strings.Mid(ApmDeviceProductFirmware + "         ", 1, 9))
                 {
                     case "022173-01":
                     case "022173-02":
@@ -94,7 +94,7 @@ namespace _022121_00_R10_00
         /// </summary>
         private void CtrlB_Cal_Ram2Rom_Click(object sender, EventArgs e)
         {
-            if (!GallenexDeviceDetected)
+            if (!ApmDeviceDetected)
             {
                 Interaction.MsgBox(BrandProdCodeName + " unit not connected, Ram 2 Rom not actioned", MsgBoxStyle.OkOnly, "Error");
             }
