@@ -50,6 +50,14 @@ namespace _022121_00_R10_00.Tests
             try { act(); } finally { timer.Stop(); timer.Dispose(); }
         }
 
+        // Opens the tabs that hold the control, as a person must before pressing it.
+        protected static void Show(Control c)
+        {
+            for (var p = c; p != null; p = p.Parent)
+                if (p is TabPage) ((TabControl)p.Parent).SelectedTab = (TabPage)p;
+            Application.DoEvents();
+        }
+
         static System.Collections.Generic.IEnumerable<Control> Controls(Control c) =>
             c.Controls.Cast<Control>().SelectMany(x => new[] { x }.Concat(Controls(x)));
 

@@ -1,0 +1,111 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+using NUnit.Framework;
+
+namespace _022121_00_R10_00.Tests
+{
+    public class JobTests : Window
+    {
+        // The stand-in meter's own calibration memory.
+        [DllImport("libhidstub.so")]
+        static extern void hidstub_read_cal(byte[] cal);
+
+        [Test]
+        public void CalibrationWrittenReachesTheMeter()
+        {
+            F.TB_Cal_12.Text = "1.5";
+            F.TB_Cal_M_SN1.Text = "7";
+            Answer(() => { Show(F.CtrlB_Cal_WriteCal); F.CtrlB_Cal_WriteCal.PerformClick(); }, "OK", "CHANGE_ME_PASSWORD");
+            var cal = new byte[256];
+            hidstub_read_cal(cal);
+            Assert.AreEqual(1.5f, BitConverter.ToSingle(cal, 48));
+            Assert.AreEqual(7, cal[252]);
+            Assert.IsTrue(F.CtrlB_Cal_Ram2Rom.Enabled);
+        }
+
+        [Test]
+        public void CalibrationFileStoredAndLoadedBack()
+        {
+            string path = TempFile(".caldata");
+            F.DevCalImage[0] = 0;
+            Array.Copy(BitConverter.GetBytes(2.25f), 0, F.DevCalImage, 48, 4);
+            Answer(() => Answer(() => { Show(F.CtrlB_Cal_StoreCal); F.CtrlB_Cal_StoreCal.PerformClick(); }, "No"), "Save", path);
+            F.TB_Cal_12.Text = "0";
+            Array.Clear(F.DevCalImage, 0, 256);
+            Answer(() => Answer(() => { Show(F.CtrlB_Cal_LoadCal); F.CtrlB_Cal_LoadCal.PerformClick(); }, "No"), "Open", path);
+            Assert.AreEqual("2.25", F.TB_Cal_12.Text);
+            File.WriteAllLines(path, new[] { "header", "999" });
+            F.DevCalImage[5] = 9;
+            Answer(() => Answer(() => Answer(() => { Show(F.CtrlB_Cal_LoadCal); F.CtrlB_Cal_LoadCal.PerformClick(); }, "OK"), "No"), "Open", path);
+            Assert.AreEqual(9, F.DevCalImage[5]);
+            Assert.AreEqual("2.25", F.TB_Cal_12.Text);
+        }
+
+        [Test]
+        public void ModeChangeRestoresThatModesDefaults()
+        {
+            F.TB_Disp_Message.Text = "XXXX";
+            Answer(() => F.APM_M2_RB_Mode_AM.Checked = true, "Yes");
+            Assert.AreEqual("I  %", F.TB_Disp_Message.Text);
+            Assert.IsTrue(F.APM_M2_GB_ExtCT.Enabled);
+            Assert.IsFalse(F.APM_M2_GB_ExtPT.Enabled);
+        }
+
+        [Test]
+        public void EachAlarmTabKeepsItsValues()
+        {
+            F.TextBox6.Text = "80";
+            F.TC_Alm.SelectedIndex = 1;
+            F.TextBox8.Text = "60";
+            F.TC_Alm.SelectedIndex = 0;
+            Assert.AreEqual("80", F.TextBox6.Text);
+            F.TC_Alm.SelectedIndex = 1;
+            Assert.AreEqual("60", F.TextBox8.Text);
+        }
+
+        [Test]
+        public void MessageEditedInEditMessReachesTheImage()
+        {
+            Show(F.TextDefBut); F.TextDefBut.PerformClick();
+            var edit = My.MyProject.Forms.EditMess;
+            edit.Controls.OfType<TextBox>().First().Text = "AB C";
+            Assert.AreEqual("AB C", F.TB_Disp_Message.Text);
+            Assert.AreEqual((byte)'C', F.DevMemImgWorking[19]);
+        }
+
+        [Test]
+        public void ModbusTabRunsTheTimerOnlyWhileOpen()
+        {
+            F.TimerMode = 5;
+            var tabs = (TabControl)F.TabPageModbusReg.Parent;
+            tabs.SelectedTab = F.TabPageModbusReg;
+            Application.DoEvents();
+            Assert.AreEqual(0, F.TimerMode);
+            Assert.IsTrue(F.Timer_BarGraph.Enabled);
+            tabs.SelectedIndex = 0;
+            Application.DoEvents();
+            Assert.IsFalse(F.Timer_BarGraph.Enabled);
+        }
+
+        [Test]
+        public void QuickSetupSetsTheScaleAndBarGraph()
+        {
+            Answer(() => { Show(F.APM_Micro_CtrlB_QS_Uni_V); F.APM_Micro_CtrlB_QS_Uni_V.PerformClick(); }, "No");
+            Assert.IsTrue(F.RB_Scale_Lin.Checked);
+            Assert.AreEqual(2, F.Track_Scale_NoDataPnts.Value);
+            Assert.AreEqual("100", F.TB_BarGraph_BGS_Disp_Max.Text);
+        }
+
+        [Test]
+        public void ResponseTrackShowsSecondsAndMinutes()
+        {
+            F.Track_Resp_Peak.Value = 1;
+            Assert.AreEqual("2.0 Sec", F.LB_Resp_Peak_Value.Text);
+            F.Track_Resp_Peak.Value = 6;
+            Assert.AreEqual("2.1 Min", F.LB_Resp_Peak_Value.Text);
+        }
+    }
+}
