@@ -107,5 +107,15 @@ namespace _022121_00_R10_00.Tests
             F.Track_Resp_Peak.Value = 6;
             Assert.AreEqual("2.1 Min", F.LB_Resp_Peak_Value.Text);
         }
+
+        [Test]
+        public void AlarmEnableAndOutputTypeEnableTheirGroups()
+        {
+            F.RB_Alm_S_Enable.Checked = true;
+            Assert.IsTrue(F.GB_Alm_T.Enabled);
+            F.RB_Outputs_Type_1_Ana.Checked = true;
+            Assert.IsTrue(F.GB_Outputs_Range_1.Enabled);
+            Assert.AreEqual("OP1 unavailable, set as analogue", F.CB_Alm_A_OP_1_Enab.Text);
+        }
     }
 }
