@@ -117,5 +117,14 @@ namespace _022121_00_R10_00.Tests
             Assert.IsTrue(F.GB_Outputs_Range_1.Enabled);
             Assert.AreEqual("OP1 unavailable, set as analogue", F.CB_Alm_A_OP_1_Enab.Text);
         }
+
+        [Test]
+        public void BarGraphPreviewLabelsFollowPercentAndCentre()
+        {
+            F.CB_BarGraph_BGS_Percent.Checked = true;
+            Assert.AreEqual(" 75", F.LB_BarGraph_BGS_Bar_3_4.Text);
+            F.CB_BarGraph_BGS_Centre.Checked = true;
+            Assert.AreEqual("-50", F.LB_BarGraph_BGS_Bar_1_4.Text);
+        }
     }
 }
