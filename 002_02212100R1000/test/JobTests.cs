@@ -126,5 +126,22 @@ namespace _022121_00_R10_00.Tests
             F.CB_BarGraph_BGS_Centre.Checked = true;
             Assert.AreEqual("-50", F.LB_BarGraph_BGS_Bar_1_4.Text);
         }
+
+        [Test]
+        public void ScalingChoiceEnablesItsPanelAndResetLeavesTwoPoints()
+        {
+            Show(F.Panel_Scale_SO);
+            F.RB_Scale_SO.Checked = true;
+            Assert.IsTrue(F.Panel_Scale_SO.Enabled);
+            Assert.IsFalse(F.Panel_Scale_Lin_Graph.Visible);
+            F.RB_Scale_Lin.Checked = true;
+            Assert.IsTrue(F.Panel_Scale_Lin_Graph.Visible);
+            F.Track_Scale_NoDataPnts.Value = 5;
+            Show(F.CtrlB_Scale_Lin_Reset);
+            F.CtrlB_Scale_Lin_Reset.PerformClick();
+            Assert.AreEqual(2, F.Track_Scale_NoDataPnts.Value);
+            Assert.AreEqual("100", F.Lin_Out_1.Text);
+            Assert.IsFalse(F.Lin_In_2.Visible);
+        }
     }
 }
