@@ -119,7 +119,6 @@ namespace _022121_00_R10_00
                 lstResults.Items.Add("  Product = " + ApmDeviceProductName);
                 lstResults.Items.Add("  Firmware = " + ApmDeviceProductFirmware);
             }
-            LoadToolStripMenuItem.Enabled = SaveToolStripMenuItem1.Enabled = ApmDeviceDetected;
             Functions.GoLoadDefaults();
             Functions.TransferDevMemImgWorkingToForm();
         }
