@@ -143,5 +143,32 @@ namespace _022121_00_R10_00.Tests
             Assert.AreEqual("100", F.Lin_Out_1.Text);
             Assert.IsFalse(F.Lin_In_2.Visible);
         }
+
+        [Test]
+        public void LinearGraphDrawsTheRisingTable()
+        {
+            Show(F.Panel_Scale_Lin_Graph);
+            F.RB_Scale_Lin.Checked = true;
+            F.Track_Scale_NoDataPnts.Value = 2;
+            F.Lin_In_0.Text = "0"; F.Lin_Out_0.Text = "0";
+            F.Lin_In_1.Text = "10"; F.Lin_Out_1.Text = "100";
+            Assert.IsTrue(DarkInTopQuarter());
+            F.Lin_Out_1.Text = "0";
+            Assert.IsFalse(DarkInTopQuarter());
+        }
+
+        bool DarkInTopQuarter()
+        {
+            var P = F.Panel_Scale_Lin_Graph;
+            using (var B = new System.Drawing.Bitmap(P.Width, P.Height))
+            {
+                P.DrawToBitmap(B, new System.Drawing.Rectangle(0, 0, P.Width, P.Height));
+                for (int y = 3; y < P.Height / 4; y++)
+                    for (int x = 3; x < P.Width - 3; x++)
+                        if (B.GetPixel(x, y).GetBrightness() < 0.5f)
+                            return true;
+            }
+            return false;
+        }
     }
 }
