@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -106,6 +107,9 @@ namespace _022121_00_R10_00.Tests
             Assert.AreEqual("2.0 Sec", F.LB_Resp_Peak_Value.Text);
             F.Track_Resp_Peak.Value = 6;
             Assert.AreEqual("2.1 Min", F.LB_Resp_Peak_Value.Text);
+            F.TrackBar7.Value = 3;
+            typeof(TrackBar).GetMethod("OnScroll", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(F.TrackBar7, new object[] { EventArgs.Empty });
+            Assert.AreEqual("14 Sec", F.TrackBar7Label.Text);
         }
 
         [Test]
