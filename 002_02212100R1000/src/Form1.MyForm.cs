@@ -133,8 +133,8 @@ namespace _022121_00_R10_00
                         // keeps its own default folder.
                         Interaction.SaveSetting(Path.GetFileName(Assembly.GetExecutingAssembly().GetName().CodeBase), "DataStorage", "Path", DataStoragePath);
                     }
-                    // When Dir finds no normal file in the folder, MkDir is called before saving.
-                    if (Operators.CompareString(FileSystem.Dir(FilePath + "\\*.*", FileAttribute.Normal), "", false) == 0)
+                    // When the folder does not exist yet, MkDir makes it before saving.
+                    if (!Directory.Exists(FilePath))
                     {
                         FileSystem.MkDir(FilePath);
                     }
@@ -169,7 +169,7 @@ namespace _022121_00_R10_00
                         DataStoragePath = FilePath;
                         Interaction.SaveSetting(Path.GetFileName(Assembly.GetExecutingAssembly().GetName().CodeBase), "DataStorage", "Path", DataStoragePath);
                     }
-                    if (Operators.CompareString(FileSystem.Dir(FilePath + "\\*.*", FileAttribute.Normal), "", false) == 0)
+                    if (!Directory.Exists(FilePath))
                     {
                         FileSystem.MkDir(FilePath);
                     }

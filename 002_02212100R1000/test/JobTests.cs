@@ -30,7 +30,10 @@ namespace _022121_00_R10_00.Tests
         [Test]
         public void CalibrationFileStoredAndLoadedBack()
         {
-            string path = TempFile(".caldata");
+            // A new, empty folder that is not the default one.
+            string dir = Path.Combine(Path.GetTempPath(), "EmptyCalFolder");
+            if (Directory.Exists(dir)) Directory.Delete(dir, true);
+            string path = Path.Combine(Directory.CreateDirectory(dir).FullName, "cal.caldata");
             F.DevCalImage[0] = 0;
             Array.Copy(BitConverter.GetBytes(2.25f), 0, F.DevCalImage, 48, 4);
             Answer(() => Answer(() => { Show(F.CtrlB_Cal_StoreCal); F.CtrlB_Cal_StoreCal.PerformClick(); }, "No"), "Save", path);
