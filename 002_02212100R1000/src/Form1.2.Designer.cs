@@ -42,7 +42,7 @@ namespace _022121_00_R10_00
                     }
                 }
 
-                if (F_Y == F_Y1)
+                if (F_Y == F_Y1 || F_X == F_X1)
                 {
                     e.Graphics.DrawLine(System.Drawing.Pens.Black, 0, Panel_Scale_Lin_Graph.Height / 2, Panel_Scale_Lin_Graph.Width, Panel_Scale_Lin_Graph.Height / 2);
                     return;

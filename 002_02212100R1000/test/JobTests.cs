@@ -162,6 +162,11 @@ namespace _022121_00_R10_00.Tests
             Assert.IsTrue(DarkInTopQuarter());
             F.Lin_Out_1.Text = "0";
             Assert.IsFalse(DarkInTopQuarter());
+            // Equal inputs set outside linear mode are not validated, so the graph gets them.
+            F.RB_Scale_None.Checked = true;
+            F.Lin_In_1.Text = "0"; F.Lin_Out_1.Text = "100";
+            F.RB_Scale_Lin.Checked = true;
+            Assert.IsFalse(DarkInTopQuarter());
         }
 
         bool DarkInTopQuarter()
