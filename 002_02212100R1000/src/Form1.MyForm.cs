@@ -351,7 +351,7 @@ namespace _022121_00_R10_00
                 // Unchecked as well as disabled, so a hidden peak-hold setting is not left on.
                 this.CB_BarGraph_BGS_Peak_Hold.Checked = false;
                 this.LB_Resp_Peak.Enabled = false;
-                this.GB_Resp_Peak.Enabled = true;
+                this.GB_Resp_Peak.Enabled = false;
                 this.Track_Resp_Peak.Enabled = false;
             }
         }
