@@ -1226,6 +1226,8 @@ Test_Error:
                             Form1.SaveToolStripMenuItem1.Enabled = True
                             GetApmInfo()
                         End If
+                        Marshal.FreeHGlobal(deviceInterfaceDetailData)
+                        deviceInterfaceDetailData = IntPtr.Zero
                     End If
                     memberIndex = memberIndex + 1
                 Loop Until lastDevice = True
@@ -1345,6 +1347,8 @@ Test_Error:
 
                     ' Get the String containing the devicePathName.
                     devicePathName(memberIndex) = Marshal.PtrToStringAuto(pdevicePathName)
+                    Marshal.FreeHGlobal(deviceInterfaceDetailData)
+                    deviceInterfaceDetailData = IntPtr.Zero
 
                     deviceFound = True
                 End If
