@@ -1255,6 +1255,7 @@ Test_Error:
                 Form1.ToolStripStatusLabel2.Text = "Connected"
                 Form1.lstResults.Items.Add("My device attached.")
             End If
+            Return Form1.ApmDeviceDetected
         Catch ex As Exception
             DisplayException("RegisterMyApm", ex)
             Throw
