@@ -876,6 +876,7 @@ Module Functions
             strData = FileReader.ReadLine()
         Catch ex As Exception
             MsgBox("Error opening file", MsgBoxStyle.Exclamation, "Error")
+            FileReader.Close()
             GoTo Test_Error
         End Try
 
@@ -891,8 +892,10 @@ Module Functions
             Next MemCount
         Catch ex As Exception
             MsgBox("Error opening file", MsgBoxStyle.Exclamation, "Error")
+            FileReader.Close()
             GoTo Test_Error
         End Try
+        FileReader.Close()
         ' Reached only when every line was converted, so the working image is replaced in one
         ' pass.
         For MemCount = 0 To Count - 1
