@@ -930,8 +930,8 @@ Test_Error:
         ' The reply to command 25 is overwritten by the next call without being read.
         ApM_In_Data = UsbDataIO(25, Len(te), ApM_Out_Data) ' Echo
         ApM_In_Data = UsbDataIO(17, 0, ApM_Out_Data) ' Manufacturer name
-        ' Only this first query is checked for Nothing; if it fails, the method stops before the
-        ' later queries.
+        ' A Nothing reply here shows the error and stops; a later query returns Nothing once a
+        ' timeout has cleared the flag, and then leaves its field as it was.
         If (ApM_In_Data Is Nothing) Then
             MsgBox(Form1.BrandProdCodeName & " Communications Error", MsgBoxStyle.Exclamation, "Error")
             Form1.ApmDeviceDetected = False
@@ -949,7 +949,7 @@ Test_Error:
             End If
         End If
         ApM_In_Data = UsbDataIO(18, 0, ApM_Out_Data) ' Product name
-        If ApM_In_Data.Length > 3 Then
+        If ApM_In_Data IsNot Nothing AndAlso ApM_In_Data.Length > 3 Then
             ' Product name and firmware replies need a length above 2, so one- or two-character
             ' answers leave the earlier values in place.
             If ApM_In_Data(2) > 2 Then
@@ -960,7 +960,7 @@ Test_Error:
             End If
         End If
         ApM_In_Data = UsbDataIO(26, 0, ApM_Out_Data) ' Firmware version
-        If ApM_In_Data.Length > 3 Then
+        If ApM_In_Data IsNot Nothing AndAlso ApM_In_Data.Length > 3 Then
             If ApM_In_Data(2) > 2 Then
                 Form1.ApmDeviceProductFirmware = ""
                 For ix = 3 To 2 + ApM_In_Data(2)
