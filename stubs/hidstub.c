@@ -114,6 +114,7 @@ int ReadFile(intptr_t h, unsigned char *buf, int n, int *read, unsigned char *ov
 }
 
 intptr_t CreateEvent(intptr_t sec, int manual, int initial, const char *name) { return nextEvent++; }
+int CloseHandle(intptr_t h) { return 1; }
 
 int WaitForSingleObject(intptr_t ev, int ms)
 {

@@ -297,13 +297,15 @@ Module Functions
                 DisplayException("Read", ex)
                 Throw
             Finally
-                ' Both allocations are released whether the read succeeded, timed out or threw.
+                ' Both allocations and the event are released whether the read succeeded, timed out
+                ' or threw.
                 If Not (nonManagedOverlapped = IntPtr.Zero) Then
                     Marshal.FreeHGlobal(nonManagedOverlapped)
                 End If
                 If Not (nonManagedBuffer = IntPtr.Zero) Then
                     Marshal.FreeHGlobal(nonManagedBuffer)
                 End If
+                CloseHandle(eventObject)
             End Try
         End Sub
     End Class
@@ -369,6 +371,9 @@ Module Functions
     ''' </summary>
     <DllImport("kernel32.dll", SetLastError:=True, CharSet:=System.Runtime.InteropServices.CharSet.Auto)> Public Function CreateEvent(ByVal SecurityAttributes As IntPtr, ByVal bManualReset As Boolean, ByVal bInitialState As Boolean, ByVal lpName As String) As IntPtr
 
+    End Function
+
+    <DllImport("kernel32.dll", SetLastError:=True)> Public Function CloseHandle(ByVal hObject As IntPtr) As Boolean
     End Function
 
     ''' <summary>
@@ -773,6 +778,7 @@ Module Functions
                         If (Not (ptrToReadBuffer = IntPtr.Zero)) Then
                             Marshal.FreeHGlobal(ptrToReadBuffer)
                         End If
+                        CloseHandle(eventObject)
 
                     End If
                 End If
