@@ -2124,12 +2124,12 @@ Test_Error:
         ' large results. Example: low 56 and high 255 give 255 * 256 + 56 = 65336, minus 65536 =
         ' -200.
         MyTempLong = Form1.DevMemImgWorking(27) * 256 + Form1.DevMemImgWorking(26)
-        If MyTempLong > 32768 Then
+        If MyTempLong >= 32768 Then
             MyTempLong = MyTempLong - 65536
         End If
         Form1.TextBox2.Text = Format(MyTempLong, "###0")
         MyTempLong = Form1.DevMemImgWorking(29) * 256 + Form1.DevMemImgWorking(28)
-        If MyTempLong > 32768 Then
+        If MyTempLong >= 32768 Then
             MyTempLong = MyTempLong - 65536
         End If
         Form1.TextBox1.Text = Format(MyTempLong, "###0")
