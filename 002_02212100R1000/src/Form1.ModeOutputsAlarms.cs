@@ -4,6 +4,8 @@ using Microsoft.VisualBasic.CompilerServices;
 
 namespace _022121_00_R10_00
 {
+    // Form1's handlers for the linear scaling graph, the outputs, alarm enable, the Modbus tab,
+    // the message text, response, mode and quick setups; FormActions looks up the linear rows.
     [DesignerGenerated()]
     public partial class Form1 : System.Windows.Forms.Form
     {

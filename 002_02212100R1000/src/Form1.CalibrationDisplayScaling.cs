@@ -7,6 +7,8 @@ using System.Windows.Forms;
 
 namespace _022121_00_R10_00
 {
+    // Form1's handlers for calibration (write, store, load), the message editor, the bar-graph
+    // preview, the alarm tabs and the scaling choice, point count, checks and reset.
     public partial class Form1 : global::System.Windows.Forms.Form
     {
         private void CtrlB_Cal_WriteCal_Click(object sender, EventArgs e)
