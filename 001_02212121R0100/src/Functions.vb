@@ -2118,7 +2118,7 @@ Test_Error:
                 Form1.RB_Thermo_Type_B.Checked = True
         End Select
         ' Each byte becomes one character through Chr; TransferFormToDevMemImgWorking turns the
-        ' four characters of TextDef back into bytes 16 to 19.
+        ' four characters of TB_Disp_Message back into bytes 16 to 19.
         Form1.TB_Disp_Message.Text = Chr(Form1.DevMemImgWorking(16)) & Chr(Form1.DevMemImgWorking(17)) & Chr(Form1.DevMemImgWorking(18)) & Chr(Form1.DevMemImgWorking(19))
         ' Bytes 26 and 27 form a little-endian 16-bit value made signed by subtracting 65536 from
         ' large results. Example: low 56 and high 255 give 255 * 256 + 56 = 65336, minus 65536 =
@@ -2169,18 +2169,18 @@ Test_Error:
         For ix = 0 To 19
             Get_Lin_Out_Ref(ix).Text = Convert_Array_To_Double(264 + 4 * ix)
         Next ix
-        ' Byte 504 holds the point count minus one: a stored 1 to 19 gives TrackBar10 values 2 to
-        ' 20, and anything else, including 0, gives 20.
+        ' Byte 504 holds the point count minus one: a stored 1 to 19 gives Track_Scale_NoDataPnts values 2
+        ' to 20, and anything else, including 0, gives 20.
         If (Form1.DevMemImgWorking(504) >= 1) And (Form1.DevMemImgWorking(504) <= 19) Then
             Form1.Track_Scale_NoDataPnts.Value = Form1.DevMemImgWorking(504) + 1
         Else
             Form1.Track_Scale_NoDataPnts.Value = 20
         End If
 
-        ' With the controls set, UpdateScrollBar10Values shows the rows for the active points and
+        ' With the controls set, ShowLinearPointsInUse shows the rows for the active points and
         ' validates them.
         Form1.UpdateWorkingUnits()
-        UpdateScrollBar10Values()
+        ShowLinearPointsInUse()
     End Sub
 
     ''' <summary>
@@ -2334,7 +2334,7 @@ Test_Error:
                 End If
             End If
         End If
-        ' Each of the first four characters of TextDef becomes one byte; the text needs at least
+        ' Each of the first four characters of TB_Disp_Message becomes one byte; the text needs at least
         ' four characters, since Mid past the end yields an empty string that Asc rejects.
         Form1.DevMemImgWorking(16) = Asc(Mid(Form1.TB_Disp_Message.Text, 1, 1))
         Form1.DevMemImgWorking(17) = Asc(Mid(Form1.TB_Disp_Message.Text, 2, 1))
@@ -2561,7 +2561,7 @@ Test_Error:
             temp_Value = CDbl_Chk(Get_Lin_Out_Ref(ix - 1).Text) - (temp_Value * CDbl_Chk(Get_Lin_In_Ref(ix - 1).Text))
             Convert_Double_To_Array(temp_Value, 424 + 4 * ix)
         Next ix
-        ' Stores the point count minus one, so TrackBar10 = 2 stores 1.
+        ' Stores the point count minus one, so Track_Scale_NoDataPnts = 2 stores 1.
         Form1.DevMemImgWorking(504) = Form1.Track_Scale_NoDataPnts.Value - 1
     End Sub
 
@@ -2808,7 +2808,7 @@ Test_Error:
 
     ''' <summary>
     ''' Writes a default configuration to every address from 0 to 511 of Form1.DevMemImgWorking and
-    ''' makes Panel5 visible; the other controls are left as they are.
+    ''' makes Panel_Scale_Lin_Graph visible; the other controls are left as they are.
     ''' </summary>
     Public Sub GoLoadDefaults()
         Dim ix As Integer
@@ -3006,9 +3006,9 @@ Test_Error:
 
     ''' <summary>
     ''' Rows 0 and 1 always stay visible; row ix from 2 to 19 is shown only while ix is below
-    ''' TrackBar10's value, so a value of 5 shows rows 0 to 4.
+    ''' Track_Scale_NoDataPnts' value, so a value of 5 shows rows 0 to 4.
     ''' </summary>
-    Public Sub UpdateScrollBar10Values() ' Show the linearization points in use.
+    Public Sub ShowLinearPointsInUse() ' Show the linearization points in use.
         Dim ix, MaxValues As Int16
         MaxValues = Form1.Track_Scale_NoDataPnts.Value
         For ix = 2 To 19
@@ -3027,8 +3027,8 @@ Test_Error:
 
     ''' <summary>
     ''' Each active input point must be strictly greater than the one before it; failing boxes turn
-    ''' light pink, passing ones take row 0's colour, and Label74 and Label75 are shown while any
-    ''' point fails. Panel5 is then invalidated so it repaints.
+    ''' light pink, passing ones take row 0's colour, and Label74 and Label42 are shown while any
+    ''' point fails. Panel_Scale_Lin_Graph is then invalidated so it repaints.
     ''' </summary>
     Public Sub ValidateAndShowLinear()
         Dim ix, MaxValues As Int16

@@ -411,11 +411,11 @@ namespace _022121_00_R10_00
 
         private void Track_Scale_NoDataPnts_Scroll(object sender, EventArgs e)
         {
-            this.UpdateSTrack_ScaleValues();
+            this.ShowLinearPointsInUse();
         }
 
         /// <summary>Update Linear Values shown for the selected number of data points</summary>
-        public void UpdateSTrack_ScaleValues()
+        public void ShowLinearPointsInUse()
         {
             // i is the number of data points in use; rows 0 and 1 are never hidden here, so a
             // table always shows at least two points.
@@ -537,7 +537,7 @@ namespace _022121_00_R10_00
             // Setting Value in code does not raise Scroll, so the visible rows are refreshed by
             // the call below.
             Track_Scale_NoDataPnts.Value = 2;
-            UpdateSTrack_ScaleValues();
+            ShowLinearPointsInUse();
         }
 
         private void Lin_InOut_TextChanged(object sender, EventArgs e)

@@ -9,7 +9,7 @@ namespace _022121_00_R10_00
     [DesignerGenerated()]
     public partial class Form1 : System.Windows.Forms.Form
     {
-        private void Panel5_Paint(object sender, System.Windows.Forms.PaintEventArgs e)
+        private void Panel_Scale_Lin_Graph_Paint(object sender, System.Windows.Forms.PaintEventArgs e)
         {
             if (Label74.Visible == false)
             {

@@ -372,7 +372,7 @@ namespace _022121_00_R10_00
             Put(Scl, Graph);
             Label29 = Put(Graph, new Label(), "Output");
             Panel_Scale_Lin_Graph = Put(Graph, new Panel { Size = new Size(300, 240), BorderStyle = BorderStyle.FixedSingle, BackColor = Color.White });
-            Panel_Scale_Lin_Graph.Paint += Panel5_Paint;
+            Panel_Scale_Lin_Graph.Paint += Panel_Scale_Lin_Graph_Paint;
             Label30 = Put(Graph, new Label(), "Input");
             Label42 = Put(Graph, new Label { ForeColor = Color.Red, Visible = false }, "Inputs must rise", 300);
             Label74 = Put(Graph, new Label { ForeColor = Color.Red, Visible = false }, "Linear table not valid", 300);
