@@ -2726,29 +2726,29 @@ Test_Error:
         Dim Tmp_temp As Double
         Dim Temp_sig As Double
         Dim temp_exp As Double
-        Dim Tmp_temp1, Tmp_temp2, Tmp_temp3, Tmp_temp0 As Byte
-        Tmp_temp1 = Form1.DevMemImgWorking(Location + 3)
-        Tmp_temp2 = Form1.DevMemImgWorking(Location + 2)
-        Tmp_temp3 = Form1.DevMemImgWorking(Location + 1)
-        Tmp_temp0 = Form1.DevMemImgWorking(Location)
+        Dim Byte3, Byte2, Byte1, Byte0 As Byte
+        Byte3 = Form1.DevMemImgWorking(Location + 3)
+        Byte2 = Form1.DevMemImgWorking(Location + 2)
+        Byte1 = Form1.DevMemImgWorking(Location + 1)
+        Byte0 = Form1.DevMemImgWorking(Location)
         ' Four zero bytes mean 0, which is what Convert_Double_To_Array writes for 0; without this
         ' check they would decode as 2^-127.
-        If (Tmp_temp1 = 0) And (Tmp_temp2 = 0) And (Tmp_temp3 = 0) And (Tmp_temp0 = 0) Then
+        If (Byte3 = 0) And (Byte2 = 0) And (Byte1 = 0) And (Byte0 = 0) Then
             Convert_Array_To_Double = 0
             Exit Function
         End If
         ' Extract Exponent and sign
-        If (Tmp_temp1 And &H80) <> 0 Then
+        If (Byte3 And &H80) <> 0 Then
             Temp_sig = -1
         Else
             Temp_sig = 1
         End If
-        temp_exp = ((Tmp_temp1 And &H7F) * 2)
-        If (Tmp_temp2 And &H80) <> 0 Then temp_exp += 1
+        temp_exp = ((Byte3 And &H7F) * 2)
+        If (Byte2 And &H80) <> 0 Then temp_exp += 1
         ' An exponent field of 127 gives a scale of 1; 126 halves it and 128 doubles it.
         temp_exp = 2 ^ (temp_exp - 127)
         ' Extract Mantissa
-        Tmp_temp = ((Tmp_temp2 And &H7F) * 65536) + (Tmp_temp3 * 256) + Tmp_temp0
+        Tmp_temp = ((Byte2 And &H7F) * 65536) + (Byte1 * 256) + Byte0
         Tmp_temp = Tmp_temp / 8388608
         Tmp_temp = Tmp_temp + 1
         Convert_Array_To_Double = Temp_sig * temp_exp * Tmp_temp
@@ -3033,7 +3033,7 @@ Test_Error:
     Public Sub ValidateAndShowLinear()
         Dim ix, MaxValues As Int16
         Dim Linear_Valid As Boolean
-        Dim Min_In, Max_In, Min_Out, Max_Out As Double
+        Dim Max_In, Min_In, Max_Out, Min_Out As Double
 
         MaxValues = Form1.Track_Scale_NoDataPnts.Value
         Form1.Track_Scale_NoDataPnts.Enabled = True
@@ -3057,13 +3057,13 @@ Test_Error:
         End If
 
         If Linear_Valid Then
-            Min_In = CDbl_Chk(Get_Lin_In_Ref(0).text) : Max_In = Min_In
-            Min_Out = CDbl_Chk(Get_Lin_Out_Ref(0).text) : Max_Out = Min_Out
+            Max_In = CDbl_Chk(Get_Lin_In_Ref(0).text) : Min_In = Max_In
+            Max_Out = CDbl_Chk(Get_Lin_Out_Ref(0).text) : Min_Out = Max_Out
             For ix = 1 To MaxValues - 1
-                If CDbl_Chk(Get_Lin_In_Ref(ix).text) > Min_In Then Min_In = CDbl_Chk(Get_Lin_In_Ref(ix).text)
-                If CDbl_Chk(Get_Lin_In_Ref(ix).text) < Max_In Then Max_In = CDbl_Chk(Get_Lin_In_Ref(ix).text)
-                If CDbl_Chk(Get_Lin_Out_Ref(ix).text) > Min_Out Then Min_Out = CDbl_Chk(Get_Lin_Out_Ref(ix).text)
-                If CDbl_Chk(Get_Lin_Out_Ref(ix).text) < Max_Out Then Max_Out = CDbl_Chk(Get_Lin_Out_Ref(ix).text)
+                If CDbl_Chk(Get_Lin_In_Ref(ix).text) > Max_In Then Max_In = CDbl_Chk(Get_Lin_In_Ref(ix).text)
+                If CDbl_Chk(Get_Lin_In_Ref(ix).text) < Min_In Then Min_In = CDbl_Chk(Get_Lin_In_Ref(ix).text)
+                If CDbl_Chk(Get_Lin_Out_Ref(ix).text) > Max_Out Then Max_Out = CDbl_Chk(Get_Lin_Out_Ref(ix).text)
+                If CDbl_Chk(Get_Lin_Out_Ref(ix).text) < Min_Out Then Min_Out = CDbl_Chk(Get_Lin_Out_Ref(ix).text)
             Next ix
         End If
         Form1.Panel_Scale_Lin_Graph.Invalidate()
@@ -3094,7 +3094,7 @@ Test_Error:
     ''' fields that could be filled, and returns the divided set with an "X" prefix only when
     ''' strictly more of its fields fit; otherwise the original set with a leading space.
     ''' </summary>
-    Public Function FindBestBarText(ByVal MSB As Double, ByVal LSB As Double) As String
+    Public Function FindBestBarText(ByVal DispMax As Double, ByVal DispMin As Double) As String
         Dim TLAB As String
         Dim BLAB As String
         Dim Mid_lab, Bot_lab As String
@@ -3105,15 +3105,15 @@ Test_Error:
         Bot_count = 0
         ' A field that cannot show its value comes back as spaces, and the counts skip such blank
         ' fields.
-        Mid_lab = FormatDisplayText(MSB, "1XX0", "R")
-        Bot_lab = FormatDisplayText(MSB / 10, "1XX0", "R")
+        Mid_lab = FormatDisplayText(DispMax, "1XX0", "R")
+        Bot_lab = FormatDisplayText(DispMax / 10, "1XX0", "R")
         If Mid_lab <> "    " Then Top_Count += 1
         If Bot_lab <> "    " Then Bot_count += 1
         TLAB = Mid_lab
         BLAB = Bot_lab
 
         ' Try second display format
-        Mid_val = (MSB - LSB) / 4 * 3 + LSB
+        Mid_val = (DispMax - DispMin) / 4 * 3 + DispMin
         ' For the range 100 to 0 the quarter points 75, 50 and 25 become " 75", " 50" and " 25";
         ' divided by ten, 7.5 becomes "7-5" because FormatDisplayText replaces the decimal point.
         Mid_lab = FormatDisplayText(Mid_val, "XXX", "R")
@@ -3123,7 +3123,7 @@ Test_Error:
         TLAB = TLAB & Mid_lab
         BLAB = BLAB & Bot_lab
         ' Try third Format
-        Mid_val = (MSB - LSB) / 2 + LSB
+        Mid_val = (DispMax - DispMin) / 2 + DispMin
         Mid_lab = FormatDisplayText(Mid_val, "XXX", "R")
         Bot_lab = FormatDisplayText(Mid_val / 10, "XXX", "R")
         If Mid_lab <> "   " Then Top_Count += 1
@@ -3131,7 +3131,7 @@ Test_Error:
         TLAB = TLAB & Mid_lab
         BLAB = BLAB & Bot_lab
         ' Try 4th display format
-        Mid_val = (MSB - LSB) / 4 + LSB
+        Mid_val = (DispMax - DispMin) / 4 + DispMin
         Mid_lab = FormatDisplayText(Mid_val, "XXX", "R")
         Bot_lab = FormatDisplayText(Mid_val / 10, "XXX", "R")
         If Mid_lab <> "   " Then Top_Count += 1
@@ -3139,8 +3139,8 @@ Test_Error:
         TLAB = TLAB & Mid_lab
         BLAB = BLAB & Bot_lab
         ' Try Fifth Format
-        Mid_lab = FormatDisplayText(LSB, "XX0", "L")
-        Bot_lab = FormatDisplayText(LSB / 10, "XX0", "L")
+        Mid_lab = FormatDisplayText(DispMin, "XX0", "L")
+        Bot_lab = FormatDisplayText(DispMin / 10, "XX0", "L")
         If Mid_lab <> "   " Then Top_Count += 1
         If Bot_lab <> "   " Then Bot_count += 1
         TLAB = TLAB & Mid_lab
