@@ -9,7 +9,7 @@ namespace _022121_00_R10_00
 {
     // Form1's handlers for calibration (write, store, load), the message editor, the bar-graph
     // preview, the alarm tabs and the scaling choice, point count, checks and reset.
-    public partial class Form1 : global::System.Windows.Forms.Form
+    public partial class Form1 : Form
     {
         private void CtrlB_Cal_WriteCal_Click(object sender, EventArgs e)
         {
@@ -59,14 +59,14 @@ namespace _022121_00_R10_00
                     {
                         // For the page at offset 224 this reads DevCalImage[224..255], so the
                         // serial bytes set above travel in the last page.
-                        BufferIn[ByteLoop + 2] = DevCalImage[(int)(ByteLoop + PageLoop)];
-                        ByteLoop = (byte)(ByteLoop + 1);
+                        BufferIn[ByteLoop + 2] = DevCalImage[ByteLoop + PageLoop];
+                        ByteLoop++;
                     }
                     while (ByteLoop <= 31);
                     // A reply whose byte 1 echoes 133 counts as success; anything else ends the
                     // transfer.
                     BufferOut = Functions.UsbDataIO(133, 34, BufferIn);
-                    if (BufferOut[1] != (byte)133)
+                    if (BufferOut[1] != 133)
                     {
                         // Stops at the first page that fails, so later pages are not sent; the
                         // check after the loop reports it.
@@ -74,12 +74,12 @@ namespace _022121_00_R10_00
                     }
                     // PageLoop is a ushort, so 224 + 32 = 256 fits and ends the loop without
                     // wrapping to 0.
-                    PageLoop = (ushort)(PageLoop + 32);
+                    PageLoop += 32;
                 }
                 while (PageLoop <= 255);
                 // BufferOut holds the last reply, which is the failed one after a break or the
                 // final page's reply otherwise.
-                if (BufferOut[1] != (byte)133)
+                if (BufferOut[1] != 133)
                 {
                     Interaction.MsgBox("Send " + BrandProdCodeName + " Configuration Failed", MsgBoxStyle.OkOnly, "Error");
                 }
@@ -126,7 +126,7 @@ namespace _022121_00_R10_00
                 string Filename = Path.GetFileName(this.SaveFileDialog1.FileName);
                 // Only when the chosen folder differs from the stored default is the user asked
                 // whether to make it the new default.
-                if (Operators.CompareString(DataStoragePath, FilePath, false) != 0)
+                if (DataStoragePath != FilePath)
                 {
                     if (Interaction.MsgBox("Data Storage location changed, Update Default location", MsgBoxStyle.YesNo, "Confirm") == MsgBoxResult.Yes)
                     {
@@ -164,7 +164,7 @@ namespace _022121_00_R10_00
                 string FilePath = Path.GetDirectoryName(this.OpenFileDialog1.FileName);
                 string Filename = Path.GetFileName(this.OpenFileDialog1.FileName);
                 // Same default-location handling as the save path.
-                if (Operators.CompareString(DataStoragePath, FilePath, false) != 0)
+                if (DataStoragePath != FilePath)
                 {
                     if (Interaction.MsgBox("Data Storage location changed, Update Default location", MsgBoxStyle.YesNo, "Confirm") == MsgBoxResult.Yes)
                     {
@@ -235,7 +235,7 @@ namespace _022121_00_R10_00
                 this.LB_BarGraph_BGS_Bar_1_2.Text = Strings.Mid(a, 9, 3);
                 this.LB_BarGraph_BGS_Bar_1_4.Text = Strings.Mid(a, 12, 3);
                 this.LB_BarGraph_BGS_Bar_Bottom.Text = Strings.Mid(a, 15, 3);
-                if (Operators.CompareString(Strings.Mid(a, 1, 1), "X", false) == 0)
+                if (Strings.Mid(a, 1, 1) == "X")
                 {
                     this.LB_BarGraph_BGS_X10.Visible = true;
                 }
@@ -254,7 +254,7 @@ namespace _022121_00_R10_00
                 this.LB_BarGraph_BGS_Bar_1_2.Text = Strings.Mid(b, 9, 3);
                 this.LB_BarGraph_BGS_Bar_1_4.Text = Strings.Mid(b, 12, 3);
                 this.LB_BarGraph_BGS_Bar_Bottom.Text = Strings.Mid(b, 15, 3);
-                if (Operators.CompareString(Strings.Mid(b, 1, 1), "X", false) == 0)
+                if (Strings.Mid(b, 1, 1) == "X")
                 {
                     this.LB_BarGraph_BGS_X10.Visible = true;
                 }
@@ -366,7 +366,7 @@ namespace _022121_00_R10_00
         {
             Functions.TransferFormToDevMemImgWorkingAlarm(AlarmNumber);
             // Tab index becomes the alarm number, so tab 0 is alarm 0.
-            AlarmNumber = checked((int)Math.Round(Conversion.Val(this.TC_Alm.SelectedIndex)));
+            AlarmNumber = this.TC_Alm.SelectedIndex;
             Functions.TransferDevMemImgWorkingToFormAlarm(AlarmNumber);
         }
 
@@ -437,7 +437,7 @@ namespace _022121_00_R10_00
                     ((Control)FormActions.Get_Lin_In_Ref((byte)j)).Visible = true;
                     ((Control)FormActions.Get_Lin_Out_Ref((byte)j)).Visible = true;
                 }
-                j = (short)(j + 1);
+                j++;
             }
             while (j <= 19);
             // Revalidates because a change in point count changes which rows are checked.
@@ -471,9 +471,9 @@ namespace _022121_00_R10_00
                 }
                 else
                 {
-                    ((Control)FormActions.Get_Lin_In_Ref((byte)i)).BackColor = ((Control)FormActions.Get_Lin_In_Ref((byte)0)).BackColor;
+                    ((Control)FormActions.Get_Lin_In_Ref((byte)i)).BackColor = ((Control)FormActions.Get_Lin_In_Ref(0)).BackColor;
                 }
-                i = (short)(i + 1);
+                i++;
             }
             // The two labels show a warning while any row is out of order.
             if (Isvalid)
@@ -489,9 +489,9 @@ namespace _022121_00_R10_00
             // Ranges are only taken from a table that passed the rising-input check.
             if (Isvalid)
             {
-                dbl_in_max = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)0)).Text);
+                dbl_in_max = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref(0)).Text);
                 dbl_in_min = dbl_in_max;
-                dbl_out_max = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)0)).Text);
+                dbl_out_max = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref(0)).Text);
                 dbl_out_min = dbl_out_max;
                 loopj = (short)(j - 1);
                 i = 1;
@@ -513,7 +513,7 @@ namespace _022121_00_R10_00
                     {
                         dbl_out_min = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)i)).Text);
                     }
-                    i = (short)(i + 1);
+                    i++;
                 }
             }
             // Forces the graph panel to repaint with the current table.
@@ -529,11 +529,11 @@ namespace _022121_00_R10_00
             {
                 ((Control)FormActions.Get_Lin_In_Ref((byte)i)).Text = "0";
                 ((Control)FormActions.Get_Lin_Out_Ref((byte)i)).Text = "0";
-                i = (short)(i + 1);
+                i++;
             }
             while (i <= 19);
-            ((Control)FormActions.Get_Lin_In_Ref((byte)1)).Text = "10";
-            ((Control)FormActions.Get_Lin_Out_Ref((byte)1)).Text = "100";
+            ((Control)FormActions.Get_Lin_In_Ref(1)).Text = "10";
+            ((Control)FormActions.Get_Lin_Out_Ref(1)).Text = "100";
             // Setting Value in code does not raise Scroll, so the visible rows are refreshed by
             // the call below.
             Track_Scale_NoDataPnts.Value = 2;

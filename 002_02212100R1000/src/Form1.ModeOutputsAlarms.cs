@@ -1,12 +1,11 @@
 using System;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
+using System.Windows.Forms;
 
 namespace _022121_00_R10_00
 {
     // Form1's handlers for the linear scaling graph, the outputs, alarm enable, the Modbus tab,
     // the message text, response, mode and quick setups; FormActions looks up the linear rows.
-    [DesignerGenerated()]
     public partial class Form1 : System.Windows.Forms.Form
     {
         private void Panel_Scale_Lin_Graph_Paint(object sender, System.Windows.Forms.PaintEventArgs e)
@@ -17,30 +16,30 @@ namespace _022121_00_R10_00
                 short LinPointsMax, I_X1, I_X, I_Y1, I_Y;
                 double F_X, F_X1, F_Y, F_Y1;
 
-                F_X = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(0), null, "text", new object[] { }, null, null, null)));
+                F_X = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref(0)).Text);
                 F_X1 = F_X;
-                F_Y = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(0), null, "text", new object[] { }, null, null, null)));
+                F_Y = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref(0)).Text);
                 F_Y1 = F_Y;
 
                 LinPointsMax = checked((short)Track_Scale_NoDataPnts.Value);
 
                 for (LinPnt = 1; LinPnt <= checked(LinPointsMax - 1); LinPnt++)
                 {
-                    if (Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) > F_X)
+                    if (Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)LinPnt)).Text) > F_X)
                     {
-                        F_X = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null)));
+                        F_X = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)LinPnt)).Text);
                     }
-                    if (Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) < F_X1)
+                    if (Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)LinPnt)).Text) < F_X1)
                     {
-                        F_X1 = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null)));
+                        F_X1 = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)LinPnt)).Text);
                     }
-                    if (Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) > F_Y)
+                    if (Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)LinPnt)).Text) > F_Y)
                     {
-                        F_Y = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null)));
+                        F_Y = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)LinPnt)).Text);
                     }
-                    if (Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) < F_Y1)
+                    if (Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)LinPnt)).Text) < F_Y1)
                     {
-                        F_Y1 = Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null)));
+                        F_Y1 = Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)LinPnt)).Text);
                     }
                 }
 
@@ -52,10 +51,10 @@ namespace _022121_00_R10_00
 
                 for (LinPnt = 0; LinPnt <= checked(LinPointsMax - 2); LinPnt++)
                 {
-                    I_X1 = checked((short)Math.Round((Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) - F_X1) / (F_X - F_X1) * (Panel_Scale_Lin_Graph.Width - 1)));
-                    I_Y1 = checked((short)Math.Round((Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt)), null, "text", new object[] { }, null, null, null))) - F_Y1) / (F_Y - F_Y1) * (Panel_Scale_Lin_Graph.Height - 1)));
-                    I_X = checked((short)Math.Round((Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_In_Ref(Convert.ToByte(LinPnt + 1)), null, "text", new object[] { }, null, null, null))) - F_X1) / (F_X - F_X1) * (Panel_Scale_Lin_Graph.Width - 1)));
-                    I_Y = checked((short)Math.Round((Functions.CDbl_Chk(Microsoft.VisualBasic.CompilerServices.Conversions.ToString(NewLateBinding.LateGet(FormActions.Get_Lin_Out_Ref(Convert.ToByte(LinPnt + 1)), null, "text", new object[] { }, null, null, null))) - F_Y1) / (F_Y - F_Y1) * (Panel_Scale_Lin_Graph.Height - 1)));
+                    I_X1 = checked((short)Math.Round((Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)LinPnt)).Text) - F_X1) / (F_X - F_X1) * (Panel_Scale_Lin_Graph.Width - 1)));
+                    I_Y1 = checked((short)Math.Round((Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)LinPnt)).Text) - F_Y1) / (F_Y - F_Y1) * (Panel_Scale_Lin_Graph.Height - 1)));
+                    I_X = checked((short)Math.Round((Functions.CDbl_Chk(((Control)FormActions.Get_Lin_In_Ref((byte)(LinPnt + 1))).Text) - F_X1) / (F_X - F_X1) * (Panel_Scale_Lin_Graph.Width - 1)));
+                    I_Y = checked((short)Math.Round((Functions.CDbl_Chk(((Control)FormActions.Get_Lin_Out_Ref((byte)(LinPnt + 1))).Text) - F_Y1) / (F_Y - F_Y1) * (Panel_Scale_Lin_Graph.Height - 1)));
                     checked { e.Graphics.DrawLine(System.Drawing.Pens.Black, I_X1 - 1, Panel_Scale_Lin_Graph.Height - 2 - I_Y1, I_X - 1, Panel_Scale_Lin_Graph.Height - 2 - I_Y); }
                 }
             }
@@ -262,26 +261,22 @@ namespace _022121_00_R10_00
 
         private string FormatTime(double Tm)
         {
-            string FormatTime;
-
             if (Tm < 1d)
             {
-                FormatTime = Strings.Format(Conversion.Int(Tm * 100d) / 100d, "0.00") + " Sec";
+                return Strings.Format(Conversion.Int(Tm * 100d) / 100d, "0.00") + " Sec";
             }
             else if (Tm < 10d)
             {
-                FormatTime = Strings.Format(Conversion.Int(Tm * 10d) / 10d, "#0.0") + " Sec";
+                return Strings.Format(Conversion.Int(Tm * 10d) / 10d, "#0.0") + " Sec";
             }
             else if (Tm < 60d)
             {
-                FormatTime = Strings.Format(Conversion.Int(Tm), "#0") + " Sec";
+                return Strings.Format(Conversion.Int(Tm), "#0") + " Sec";
             }
             else
             {
-                FormatTime = Strings.Format(Conversion.Int(Tm / 6d) / 10d, "#0.0") + " Min";
+                return Strings.Format(Conversion.Int(Tm / 6d) / 10d, "#0.0") + " Min";
             }
-
-            return FormatTime;
         }
 
         private void APM_M2_RB_Mode_CheckedChanged(object sender, System.EventArgs e)
