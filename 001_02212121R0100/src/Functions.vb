@@ -844,7 +844,7 @@ Module Functions
             ' close the file before exiting
             If Not FileWriter Is Nothing Then
                 ' Dispose after Close does no harm and also releases the file when a write throws.
-                DirectCast(FileWriter, IDisposable).Dispose()
+                FileWriter.Dispose()
             End If
 
         End Try
@@ -1615,9 +1615,9 @@ Test_Error:
 
                     ' Bytes after the first four remain zero from the resize.
                     outputReportBuffer(0) = 0 ' 0 = ReportID
-                    outputReportBuffer(1) = CByte(17)
-                    outputReportBuffer(2) = CByte(1)
-                    outputReportBuffer(3) = CByte(9)
+                    outputReportBuffer(1) = 17
+                    outputReportBuffer(2) = 1
+                    outputReportBuffer(3) = 9
 
                     ' Create an instance of the OutputReportViaInterruptTransfer class. 
                     Dim writeControl As New OutputReportViaInterruptTransfer
@@ -1626,8 +1626,7 @@ Test_Error:
                     bytesWritten = writeControl.Write(outputReportBuffer, writeHandle)
 
                     ' Display the result of the WriteFile request.
-                    Dim myByteWritten As Boolean = bytesWritten
-                    If myByteWritten = True Then
+                    If bytesWritten = True Then
                         Form1.lstResults.Items.Add("An Output report has been written.")
                         Form1.lstResults.Items.Add(" Output Report ID: " & String.Format("{0:X2} ", outputReportBuffer(0)))
                         Form1.lstResults.Items.Add(" Output Report Data:")
@@ -1753,10 +1752,9 @@ Test_Error:
         ' ***********************************************************************************
 
         Try
-            Dim myAction As String = action
             ' Only AddItemToListBox is acted on; any other action string passes through without
             ' effect.
-            Select Case myAction
+            Select Case action
                 Case "AddItemToListBox"
                     Form1.lstResults.Items.Add(formText)
             End Select

@@ -443,7 +443,7 @@ namespace _022121_00_R10_00
         }
     }
 
-    internal static partial class FormActions
+    internal static class FormActions
     {
         public static object Get_Lin_Lab_Ref(byte Index)
         {

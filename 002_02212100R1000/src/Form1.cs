@@ -15,8 +15,6 @@ namespace _022121_00_R10_00
     /// </summary>
     public partial class Form1
     {
-        private const int WM_DEVICECHANGE = 0x219;
-
         public bool ApmDeviceDetected;
         public string ApmDevicePathName = "", ApmDeviceManufacturer = "", ApmDeviceProductName = "", ApmDeviceProductFirmware = "";
         public string BrandProdCodeName = "APM";
@@ -125,7 +123,7 @@ namespace _022121_00_R10_00
 
         protected override void WndProc(ref Message m)
         {
-            if (m.Msg == WM_DEVICECHANGE)
+            if (m.Msg == Functions.WM_DEVICECHANGE)
                 Functions.OnDeviceChange(m);
             base.WndProc(ref m);
         }
