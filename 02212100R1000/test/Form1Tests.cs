@@ -8,7 +8,7 @@ using NUnit.Framework;
 
 namespace _022121_00_R10_00.Tests
 {
-    public class JobTests : Window
+    public class Form1Tests : Window
     {
         // The stand-in meter's own calibration memory.
         [DllImport("libhidstub.so")]
