@@ -3223,7 +3223,7 @@ Test_Error:
         Return temp_str
     End Function
 
-    Public Function ReturnDefaulttext() As String
+    Public Function ReturnDefaultText() As String
         Return "V  %"
     End Function
 
